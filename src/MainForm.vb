@@ -277,6 +277,7 @@ Public Class MainForm
             current = Nothing
             lastItems = Nothing
             results.Rows.Clear()
+            summary.Text = String.Empty
             drawing.Invalidate()
             MessageBox.Show(ex.Message, "Controllo dati", MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End Try
@@ -309,7 +310,11 @@ Public Class MainForm
                 Using br As New SolidBrush(p(i Mod p.Length))
                     g.FillRectangle(br, startX, band.Y, segment, band.Height)
                 End Using
-                If segment >= 45 Then g.DrawString(lastItems(i).Name & " ×" & qty, New Font(Font.FontFamily, 9, FontStyle.Bold), Brushes.White, startX + 4, band.Y + 17)
+                If segment >= 45 Then
+                    Using f As New Font(Font.FontFamily, 9, FontStyle.Bold)
+                        g.DrawString(lastItems(i).Name & " ×" & qty, f, Brushes.White, startX + 4, band.Y + 17)
+                    End Using
+                End If
                 startX += segment
             Next
         End If

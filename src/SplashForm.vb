@@ -56,7 +56,7 @@ Public Class SplashForm
                             Using subtitleFont As New Font("Segoe UI", 13, FontStyle.Regular)
                                 Using authorFont As New Font("Segoe UI", 18, FontStyle.Bold)
                                     Using footerFont As New Font("Segoe UI", 10, FontStyle.Regular)
-                                        Dim format As New StringFormat() With {
+                                        Using format As New StringFormat() With {
                                         .Alignment = StringAlignment.Center,
                                         .LineAlignment = StringAlignment.Center
                                     }
@@ -71,6 +71,7 @@ Public Class SplashForm
                                         graphics.DrawString("Ing. Paolo Bianchi", authorFont, titleBrush, New RectangleF(20, 211, 610, 42), format)
                                         graphics.DrawString("© 2026 Paolo Bianchi - Tutti i diritti riservati", footerFont, footerBrush, New RectangleF(20, 273, 610, 24), format)
                                         graphics.DrawString("www.paolobianchi.example", footerFont, footerBrush, New RectangleF(20, 298, 610, 24), format)
+                                        End Using
 
                                     End Using
                                 End Using
