@@ -119,13 +119,13 @@ Public Class MainForm
                                           End Sub
         root.Controls.Add(workspace, 0, 2)
 
-        Dim rangeContainer As New TableLayoutPanel() With {
+        Dim itemsContainer As New TableLayoutPanel() With {
             .Dock = DockStyle.Fill,
             .RowCount = 2
         }
-        rangeContainer.RowStyles.Add(New RowStyle(SizeType.Absolute, 36))
-        rangeContainer.RowStyles.Add(New RowStyle(SizeType.Percent, 100))
-        rangeContainer.Controls.Add(New Label() With {
+        itemsContainer.RowStyles.Add(New RowStyle(SizeType.Absolute, 36))
+        itemsContainer.RowStyles.Add(New RowStyle(SizeType.Percent, 100))
+        itemsContainer.Controls.Add(New Label() With {
             .Text = "OGGETTI DISPONIBILI", .Dock = DockStyle.Fill, .Font = New Font(Font, FontStyle.Bold)
         }, 0, 0)
 
@@ -137,8 +137,8 @@ Public Class MainForm
         data.Columns.Add("Weight", "Peso (unità intere)")
         data.Columns.Add("Value", "Valore")
         data.Columns.Add("Quantity", "Quantità disponibile")
-        rangeContainer.Controls.Add(data, 0, 1)
-        workspace.Panel1.Controls.Add(rangeContainer)
+        itemsContainer.Controls.Add(data, 0, 1)
+        workspace.Panel1.Controls.Add(itemsContainer)
 
         Dim resultContainer As New TableLayoutPanel() With {
             .Dock = DockStyle.Fill,
@@ -298,7 +298,7 @@ Public Class MainForm
         ' A zero capacity is skipped, since segment length divides by it.
         If current.Capacity > 0 Then
             Dim startX As Single = band.X
-            Dim p As Color() = {Color.SteelBlue, Color.SeaGreen, Color.IndianRed, Color.Goldenrod, Color.MediumPurple, Color.Teal}
+            Dim palette As Color() = {Color.SteelBlue, Color.SeaGreen, Color.IndianRed, Color.Goldenrod, Color.MediumPurple, Color.Teal}
             For i As Integer = 0 To lastItems.Count - 1
                 Dim qty As Integer = current.Counts(i)
                 If qty = 0 Then Continue For
@@ -307,7 +307,7 @@ Public Class MainForm
                 ' Length is band width times weight over capacity, e.g. 500 pixels, weight 4,
                 ' capacity 8 gives 250.
                 Dim segment As Single = CSng(CDbl(band.Width) * CDbl(weight) / current.Capacity)
-                Using br As New SolidBrush(p(i Mod p.Length))
+                Using br As New SolidBrush(palette(i Mod palette.Length))
                     g.FillRectangle(br, startX, band.Y, segment, band.Height)
                 End Using
                 If segment >= 45 Then
@@ -337,17 +337,17 @@ Public Class MainForm
     Private Sub ExportCsv(sender As Object, e As EventArgs)
         Try
             Dim items As List(Of KnapsackItem) = ReadItems()
-            Using x As New SaveFileDialog() With {
+            Using dialog As New SaveFileDialog() With {
                 .Filter = "CSV (*.csv)|*.csv",
                 .FileName = "knapsack_oggetti.csv"
             }
-                If x.ShowDialog() <> DialogResult.OK Then Return
+                If dialog.ShowDialog() <> DialogResult.OK Then Return
                 ' Written with a byte order mark; ImportCsv strips a leading U+FEFF before
                 ' matching the header.
-                Using o As New StreamWriter(x.FileName, False, New UTF8Encoding(True))
-                    o.WriteLine("Oggetto;Peso;Valore;Quantita")
+                Using writer As New StreamWriter(dialog.FileName, False, New UTF8Encoding(True))
+                    writer.WriteLine("Oggetto;Peso;Valore;Quantita")
                     For Each item As KnapsackItem In items
-                        o.WriteLine(String.Join(";", {
+                        writer.WriteLine(String.Join(";", {
                             EscapeCsv(item.Name),
                             item.Weight.ToString(CultureInfo.InvariantCulture),
                             item.Value.ToString(CultureInfo.InvariantCulture),
@@ -396,11 +396,11 @@ Public Class MainForm
     ''' succeed, so a bad file leaves the current items untouched.
     ''' </summary>
     Private Sub ImportCsv(sender As Object, e As EventArgs)
-        Using x As New OpenFileDialog() With {.Filter = "CSV (*.csv)|*.csv"}
-            If x.ShowDialog() <> DialogResult.OK Then Return
+        Using dialog As New OpenFileDialog() With {.Filter = "CSV (*.csv)|*.csv"}
+            If dialog.ShowDialog() <> DialogResult.OK Then Return
             Try
                 Dim imported As New List(Of KnapsackItem)()
-                Dim rows As String() = File.ReadAllLines(x.FileName, Encoding.UTF8)
+                Dim rows As String() = File.ReadAllLines(dialog.FileName, Encoding.UTF8)
                 For i As Integer = 0 To rows.Length - 1
                     If String.IsNullOrWhiteSpace(rows(i)) Then Continue For
                     Dim parts As List(Of String) = SplitCsv(rows(i))
