@@ -261,8 +261,7 @@ Public Class MainForm
     Private Sub Optimize(sender As Object, e As EventArgs)
         Try
             Dim items As List(Of KnapsackItem) = ReadItems()
-            Dim m As KnapsackMode = CType(mode.SelectedIndex, KnapsackMode)
-            Dim outcome As KnapsackResult = KnapsackSolver.Solve(items, Decimal.ToInt32(capacity.Value), m)
+            Dim outcome As KnapsackResult = KnapsackSolver.Solve(items, Decimal.ToInt32(capacity.Value), CType(mode.SelectedIndex, KnapsackMode))
             lastItems = items
             current = outcome
             results.Rows.Clear()
@@ -306,7 +305,7 @@ Public Class MainForm
                 Dim weight As Long = CLng(lastItems(i).Weight) * qty
                 ' Length is band width times weight over capacity, e.g. 500 pixels, weight 4,
                 ' capacity 8 gives 250.
-                Dim segment As Single = CSng(CDbl(band.Width) * CDbl(weight) / current.Capacity)
+                Dim segment As Single = CSng(CDbl(band.Width) * weight / current.Capacity)
                 Using br As New SolidBrush(palette(i Mod palette.Length))
                     g.FillRectangle(br, startX, band.Y, segment, band.Height)
                 End Using
